@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="DialysisMedicineRequest.aspx.vb" Inherits="NS_MedicineRequest" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="DialysisMedicineRequest.aspx.vb" Inherits="NS_MedicineRequest" %>
 
 <html>
 <head id='Head1'>
@@ -87,6 +87,13 @@
         background-color: #eee9e9;
         color: #0000CC;
         text-transform: uppercase;
+    }
+
+    #UpdatePanel2
+    {
+        width: 100%;
+        height: 100%;
+        box-sizing: border-box; /*background-color: antiquewhite; */
     }
 </style>
 <script language="javascript" type="text/javascript" src="../Scripts/jquery-1.8.0.min.js"></script>
@@ -303,7 +310,7 @@
             <div class="Clear">
             </div>
             
-            <asp:UpdatePanel ID="UpdatePanel2" runat="server" style="width: 100%; height: 100%; box-sizing: border-box; /*background-color: antiquewhite; */">
+            <asp:UpdatePanel ID="UpdatePanel2" runat="server">
                 <ContentTemplate>
                     <div style="width: 100%; height: 142px; box-sizing: border-box; border: 1px solid rgba(0, 107, 0, 0.12);">
                         <table style="width: 99%; height: 100%;" border="0">
