@@ -89,6 +89,12 @@
         text-transform: uppercase;
     }
 
+    /* The header row's cells ask for more than the row's width: keep these two wide enough to be used. */
+    #DdlPharmasy, #txtCommonMed
+    {
+        min-width: 120px;
+    }
+
     #UpdatePanel2
     {
         width: 100%;
@@ -117,7 +123,8 @@
     }
 </script>
 <script language="javascript" type="text/javascript">
-    $(document).ready(function () {
+    // ASP.NET AJAX calls pageLoad at load and after each partial postback, which draws the pickers anew.
+    function pageLoad() {
         $(function () {
             $("#txtCommonMed").autocomplete({
                 source: function (request, response) {
@@ -139,6 +146,7 @@
                 select: function (event, ui) {
                     document.getElementById('txtCommonMed').value = ui.item.countryName;
                     $('#hidCommnmedCode')[0].value = ui.item.countryId;
+                    document.getElementById('btndummy').click();
                     return false;
                 }
             }).bind('input', function (event) {
@@ -172,7 +180,7 @@
                 }
             });
         });
-    });
+    }
 </script>
 <script language="javascript" type="text/javascript">
     var DoCode = '<%= Request("DoCode") %>';
@@ -208,7 +216,7 @@
         }
     }
 
-    function numOnly(e, i) {
+    function numOnlyDecimal(e, i) {
         var key;
         if (window.event) key = window.event.keyCode;
         else if (e) key = e.which;
@@ -348,17 +356,17 @@
                                     Priority
                                 </td>
                                 <td style="width: 8%;">
+                                    <asp:DropDownList ID="DdlPrioriytStat" runat="server" CssClass="input_allocate Mandatory"
+                                        TabIndex="3" Style="width: 76%">
+                                        <asp:ListItem Value="H" Text="High"></asp:ListItem>
+                                        <asp:ListItem Value="L" Text="Low"></asp:ListItem>
+                                    </asp:DropDownList>
                                 </td>
                                 <td style="width: 8%;">
                                     Req.Date
                                 </td>
                                 <td style="width: 8%; color: green;">
                                     <div id="div_ReqDate" runat="server" class="bedshift_popup_txt2" style="border: none;">
-                                        <asp:DropDownList ID="DdlPrioriytStat" runat="server" CssClass="input_allocate Mandatory"
-                                            TabIndex="3" Style="width: 76%">
-                                            <asp:ListItem Value="H" Text="High"></asp:ListItem>
-                                            <asp:ListItem Value="L" Text="Low"></asp:ListItem>
-                                        </asp:DropDownList>
                                     </div>
                                 </td>
                                 <td style="width: 6%;">
@@ -477,7 +485,7 @@
                                     </td>
                                     <td width="5%" style="text-align: right;">
                                         <input type="text" class="input_txt6 Mandatory" id="TxtAmount" runat="server"
-                                            value="0.00" style="width: 80%; text-align: right;" disabled="true" />
+                                            value="0.00" style="width: 80%; text-align: right;" readonly="readonly" />
                                         <input type="hidden" id="HidUnitAmount" runat="server" />
                                         <input type="hidden" id="hidFootTotalAmount" runat="server" />
                                     </td>

@@ -379,7 +379,6 @@ Partial Public Class NS_MedicineRequest
                 drTemp("MedicineCode") = rId("MedicineCode")
                 drTemp("Qty") = rId("Qty")
                 drTemp("Amount") = rId("Amount")
-                dQty = Convert.ToDouble(dQty) + drTemp("Amount")
 
 
                 drTemp("TotalAmount") = dQty
@@ -406,6 +405,7 @@ Partial Public Class NS_MedicineRequest
                         strMessage = strMessage & "," & rId("Medicine")
                     End If
                 Else
+                    dQty = Convert.ToDouble(dQty) + drTemp("Amount")
                     dtTemp.Rows.Add(drTemp)
                 End If
             Next
@@ -774,6 +774,7 @@ Partial Public Class NS_MedicineRequest
 
         objGenFun.RunScript(Me, "DrawPicker();", False)
         Clear()
+        LoadInPatientInfo()
     End Sub
     Private Sub Clear()
         FillRepeater()
@@ -792,4 +793,31 @@ Partial Public Class NS_MedicineRequest
         DdlPharmasy.Enabled = True
     End Sub
 
+    <WebMethod()>
+    Public Shared Function FetchCommonMed(ByVal Medicine As String) As List(Of Object)
+        Dim objMed As New IPMedicineRequestBLL
+        Return (From dr As DataRow In objMed.GetCommonMedPackage(Medicine).Rows
+                Select CObj(New With {.label = dr("COC_DESC"), .countryName = dr("COC_DESC"), .countryId = dr("CO_CODE")})).ToList()
+    End Function
+
+    <WebMethod(EnableSession:=True)>
+    Public Shared Function FetchBillingdoctors(ByVal doctors As String) As List(Of Object)
+        Dim objDoctor As New DoctorBLL
+        Return (From dr As DataRow In objDoctor.GetUserWiseDoctors(doctors, "", HttpContext.Current.Session("HoCode")).Rows
+                Select CObj(New With {.label = dr("DocName"), .val = dr("DOCODE")})).ToList()
+    End Function
+
+    <WebMethod()>
+    Public Shared Function FetchGeneric(ByVal Generic As String) As List(Of Object)
+        Dim objMed As New IPMedicineRequestBLL
+        Return (From dr As DataRow In objMed.GetGenericNames(Generic).Rows
+                Select CObj(New With {.label = dr("ge_name"), .val = dr("ge_code")})).ToList()
+    End Function
+
+    <WebMethod()>
+    Public Shared Function FetchMedicine(ByVal GenericCode As String, ByVal Medicine As String) As List(Of Object)
+        Dim objMed As New IPMedicineRequestBLL
+        Return (From dr As DataRow In objMed.GetMedicinesOfGeneric(GenericCode, Medicine).Rows
+                Select CObj(New With {.label = dr("me_name"), .val = dr("me_code"), .price = dr("unit_price")})).ToList()
+    End Function
 End Class
