@@ -8,7 +8,7 @@ Namespace Cylaza.Sysatro.CAS.Core
         End Function
 
         ''' <param name="parameters">Names and values in turn: "@name", value, ...</param>
-        Public Shared Function CreateCommand(ByVal con As SqliteConnection, ByVal sql As String, ByVal ParamArray parameters() As Object) As SqliteCommand
+        Private Shared Function CreateCommand(ByVal con As SqliteConnection, ByVal sql As String, ByVal ParamArray parameters() As Object) As SqliteCommand
             Dim cmd As SqliteCommand = con.CreateCommand()
             cmd.CommandText = sql
             For i As Integer = 0 To parameters.Length - 2 Step 2

@@ -60,7 +60,7 @@ function DrawPicker() {
             return false;
         }
     });
-    entryField('TxtQty').bind('keyup', showEntryAmount);
+    entryField('TxtQty').unbind('keyup', showEntryAmount).bind('keyup', showEntryAmount);
 }
 
 $(function () {
