@@ -19,8 +19,9 @@ Namespace Cylaza.Sysatro.CAS.Core
 
         Public Shared Function GetTable(ByVal sql As String, ByVal ParamArray parameters() As Object) As DataTable
             Dim dt As New DataTable
-            Using con As SqliteConnection = OpenConnection(), cmd As SqliteCommand = CreateCommand(con, sql, parameters), reader As SqliteDataReader = cmd.ExecuteReader()
-                dt.Load(reader)
+            ' Not DataTable.Load: it makes constraints of the reader's keys, and a join reports each table's key as unique.
+            Using con As SqliteConnection = OpenConnection(), cmd As SqliteCommand = CreateCommand(con, sql, parameters), adapter As New SqliteDataAdapter(cmd)
+                adapter.Fill(dt)
             End Using
             Return dt
         End Function

@@ -142,7 +142,7 @@ Public Class MedicineRequestTests
     End Sub
 
     <Fact>
-    Public Sub ChangeSavedRequest_EditedLineIsUpdatedAndRemovedLineDeleted()
+    Public Sub ChangeSavedRequest_EditedLineIsUpdatedRemovedLineDeletedAndAddedLineOfTheSameGenericKept()
         Dim page As PageClient = PageClient.Open("IP000302")
         Dim reqNo As String = SaveTwoLines(page)
         page.OpenRequest(reqNo)
@@ -153,10 +153,12 @@ Public Class MedicineRequestTests
         page.SetField("TxtAmount", "227.50")
         page.ClickImage("imgAdd")
         page.ClickImage("imgDelete", 1)
+        ' A second medicine of the same generic: the changed request must open again with both.
+        page.AddLine("Heparin", "G001", "Heparin 1000 IU Inj", "M002", 18, 5)
         page.PostBack("btSave")
         Assert.Contains(Saved, page.Html)
         page.OpenRequest(reqNo)
-        Assert.Equal({"M001 x 5 = 227.5"}, page.Lines())
+        Assert.Equal({"M001 x 5 = 227.5", "M002 x 5 = 90"}, page.Lines())
     End Sub
 
     <Fact>
