@@ -683,7 +683,9 @@ Partial Public Class NS_MedicineRequest
                     DirectCast(.FindControl("hidFootQty"), HtmlInputHidden).Value = ""
                     DirectCast(.FindControl("TxtAmount"), HtmlInputText).Value = ""
                     DirectCast(.FindControl("HidUnitAmount"), HtmlInputHidden).Value = ""
+                    DirectCast(.FindControl("hidFootItemSlno"), HtmlInputHidden).Value = ""
                 End With
+                hdnMode.Value = ""
         End Select
     End Sub
     Protected Sub btSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btSave.Click
@@ -696,6 +698,7 @@ Partial Public Class NS_MedicineRequest
 
                 Dim repeaterItemEventArg As RepeaterCommandEventArgs = New RepeaterCommandEventArgs(CType(RptAddItems.Controls(RptAddItems.Controls.Count - 1), RepeaterItem), btnAdd, cmdEventArg)
 
+                ViewState("Added") = ""
                 RptAddItems_ItemCommand(btnAdd, repeaterItemEventArg)
                 If ViewState("Added") = "Y" Then
                     SaveMedicineRequest()

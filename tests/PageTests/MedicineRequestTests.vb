@@ -95,13 +95,14 @@ Public Class MedicineRequestTests
     End Sub
 
     <Fact>
-    Public Sub ClearEntryRow_EmptiesIt()
+    Public Sub ClearEntryRow_EmptiesItAndEndsAnEdit()
         Dim page As PageClient = PageClient.Open()
-        page.SetField("TxtGenericName", "Heparin")
-        page.SetField("hidFootGenericCode", "G001")
-        page.SetField("TxtQty", "4")
+        AddHeparin(page)
+        page.ClickImage("imgEdit")
         page.ClickImage("imgclear")
         Assert.Equal("", page.Field("TxtGenericName") & page.Field("hidFootGenericCode") & page.Field("TxtQty"))
+        AddEpoetin(page)
+        Assert.Equal({"M001 x 2 = 91.00", "M004 x 1 = 620.25"}, page.Lines())
     End Sub
 
     <Fact>
@@ -200,7 +201,7 @@ Public Class MedicineRequestTests
     End Sub
 
     <Fact>
-    Public Sub AddRow_WarnsOfAMissingGenericMedicineOrQuantityAndOfAMedicineAddedTwice()
+    Public Sub AddRow_WarnsOfAMissingGenericMedicineOrQuantityAndOfAMedicineAddedTwiceEvenOnSave()
         Dim page As PageClient = PageClient.Open()
         page.ClickImage("imgAdd")
         Assert.Contains(Warning("Please select generic name"), page.Html)
@@ -215,6 +216,9 @@ Public Class MedicineRequestTests
         AddHeparin(page)
         AddHeparin(page, 4)
         Assert.Contains(Warning("Medicine already added"), page.Html)
+        ChooseLists(page)
+        page.PostBack("btSave")
+        Assert.DoesNotContain(Saved, page.Html)
         Assert.Equal({"M001 x 2 = 91.00"}, page.Lines())
     End Sub
 
