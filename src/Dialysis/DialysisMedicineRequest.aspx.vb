@@ -398,7 +398,7 @@ Partial Public Class NS_MedicineRequest
                 End If
                 Dim dtAvail As DataTable
                 dtAvail = ObjMed.CheckAvailability(rId("MedicineCode"), DdlPharmasy.SelectedValue)
-                If dtAvail Is Nothing Or dtAvail.Rows.Count = 0 Then
+                If dtAvail Is Nothing OrElse dtAvail.Rows.Count = 0 Then
                     If strMessage = "" Then
                         strMessage = "Medicine(s) " & rId("Medicine") & ""
                     Else
@@ -588,12 +588,12 @@ Partial Public Class NS_MedicineRequest
                 RptAddItems.DataBind()
                 dAmount1 = 0.0
                 For itms As Integer = 0 To RptAddItems.Items.Count - 1
-                    dAmount1 = Convert.ToSingle(dAmount1) + Convert.ToSingle(DirectCast(RptAddItems.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
+                    dAmount1 = Convert.ToDouble(dAmount1) + Convert.ToDouble(DirectCast(RptAddItems.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                 Next
                 With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
                     Dim tdtotal As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
 
-                    tdtotal.InnerHtml = dAmount1.ToString("#.00")
+                    tdtotal.InnerHtml = FormatNumber(dAmount1, Convert.ToInt32(intDecimal))
                 End With
                 RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("TxtGenericName").Focus()
                 ViewState("Added") = "Y"
