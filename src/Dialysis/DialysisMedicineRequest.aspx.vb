@@ -11,7 +11,7 @@ Partial Public Class NS_MedicineRequest
     Private _DtCommonMed As New DataTable
     Private _genfun As New GenFunction
 
-    Private Sub LoadLaboratory()
+    Private Sub LoadOutlets()
         Try
             Dim objNurseStation As New NurseStationBLL
             Dim dtOutLets As New DataTable
@@ -145,7 +145,7 @@ Partial Public Class NS_MedicineRequest
         Dim _master As New IPMedicineRequestDto
         Dim _listIpMedical As New List(Of IPMedicineRequestDto)
         Dim objIpBLL As New IPMedicineRequestBLL
-        Dim objDialogBLL As New DialysisBLL
+        Dim objDialysisBLL As New DialysisBLL
         Dim objGenFun As New GenFunction
         Dim EditedSignal As New ArrayList
         Dim RemovedSignal As New ArrayList
@@ -260,12 +260,12 @@ Partial Public Class NS_MedicineRequest
                 Exit Sub
             End If
             If hidCommnmedCode.Value = "" Then
-                chk = objDialogBLL.SaveMedicineRequest(_master, _listIpMedical)
+                chk = objDialysisBLL.SaveMedicineRequest(_master, _listIpMedical)
             Else
                 _master.CO_Code = hidCommnmedCode.Value
                 _master.ReqNo = sPharmacyNum
 
-                chk = objDialogBLL.SaveMedicineRequestForCommonPackage(_master, _listIpMedical)
+                chk = objDialysisBLL.SaveMedicineRequestForCommonPackage(_master, _listIpMedical)
             End If
 
             If chk = True Then
@@ -347,7 +347,7 @@ Partial Public Class NS_MedicineRequest
         Dim ValidMessage As String
         ToItemSlno = 0
         railId = 0
-        Dim dQty As Double = 0
+        Dim dTotalAmount As Double = 0
         Dim dRate As Double = 0
         ValidMessage = ""
         ' Add columns to your table.
@@ -369,43 +369,43 @@ Partial Public Class NS_MedicineRequest
             Dim dtComMed As DataTable
             Dim sCOCode As String = hidCommnmedCode.Value
             dtComMed = ObjMed.GetAllCommonMedByCode(sCOCode)
-            For Each rId As DataRow In dtComMed.Rows
+            For Each drComMed As DataRow In dtComMed.Rows
                 Dim drTemp As DataRow = dtTemp.NewRow
                 SlNo = SlNo + 1
                 drTemp("Slno") = SlNo
-                drTemp("Generic") = rId("Generic")
-                drTemp("GenericCode") = rId("GenericCode")
-                drTemp("Medicine") = rId("Medicine")
-                drTemp("MedicineCode") = rId("MedicineCode")
-                drTemp("Qty") = rId("Qty")
-                drTemp("Amount") = rId("Amount")
+                drTemp("Generic") = drComMed("Generic")
+                drTemp("GenericCode") = drComMed("GenericCode")
+                drTemp("Medicine") = drComMed("Medicine")
+                drTemp("MedicineCode") = drComMed("MedicineCode")
+                drTemp("Qty") = drComMed("Qty")
+                drTemp("Amount") = drComMed("Amount")
 
 
-                drTemp("TotalAmount") = dQty
-                drTemp("Saved") = rId("Saved")
-                drTemp("Removed") = rId("Removed")
-                drTemp("Edited") = rId("Edited")
+                drTemp("TotalAmount") = dTotalAmount
+                drTemp("Saved") = drComMed("Saved")
+                drTemp("Removed") = drComMed("Removed")
+                drTemp("Edited") = drComMed("Edited")
                 drTemp("ItemSlno") = SlNo
-                drTemp("UnitAmount") = rId("UnitAmount")
+                drTemp("UnitAmount") = drComMed("UnitAmount")
                 railId = SlNo
                 drTemp("BILLNO") = "N"
                 If drTemp("Qty") = "0" Then
                     If ValidMessage = "" Then
-                        ValidMessage = "Set Quantity Greater Than 0 for " & rId("Medicine") & " "
+                        ValidMessage = "Set Quantity Greater Than 0 for " & drComMed("Medicine") & " "
                     Else
-                        ValidMessage = ValidMessage & "," & rId("Medicine")
+                        ValidMessage = ValidMessage & "," & drComMed("Medicine")
                     End If
                 End If
                 Dim dtAvail As DataTable
-                dtAvail = ObjMed.CheckAvailability(rId("MedicineCode"), DdlPharmasy.SelectedValue)
+                dtAvail = ObjMed.CheckAvailability(drComMed("MedicineCode"), DdlPharmasy.SelectedValue)
                 If dtAvail Is Nothing OrElse dtAvail.Rows.Count = 0 Then
                     If strMessage = "" Then
-                        strMessage = "Medicine(s) " & rId("Medicine") & ""
+                        strMessage = "Medicine(s) " & drComMed("Medicine") & ""
                     Else
-                        strMessage = strMessage & "," & rId("Medicine")
+                        strMessage = strMessage & "," & drComMed("Medicine")
                     End If
                 Else
-                    dQty = Convert.ToDouble(dQty) + drTemp("Amount")
+                    dTotalAmount = Convert.ToDouble(dTotalAmount) + drTemp("Amount")
                     dtTemp.Rows.Add(drTemp)
                 End If
             Next
@@ -420,7 +420,7 @@ Partial Public Class NS_MedicineRequest
                     _genfun.RunScript(Me, "ShowError('Warning','" + System.Web.HttpUtility.JavaScriptStringEncode(ValidMessage) + "');", True)
                 End If
             End If
-            Dim TotAmount As Double = dQty
+            Dim TotAmount As Double = dTotalAmount
             With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
                 Dim tdtotal As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
                 tdtotal.InnerHtml = TotAmount
@@ -441,7 +441,7 @@ Partial Public Class NS_MedicineRequest
             LoadPharmacy()
             Me.FillRepeater()
             LoadInPatientInfo()
-            LoadLaboratory()
+            LoadOutlets()
 
             Dim dtDoct As DataTable
 
@@ -561,8 +561,8 @@ Partial Public Class NS_MedicineRequest
                         drTemp("ItemSlno") = ToItemSlno + 1
                     Else
                         objGenFun.RunScript(Me, "ShowError('Warning','Medicine already added');", False)
-                        Dim hidFootMedicineCode As HtmlInputText = DirectCast(.FindControl("TxtMedicineName"), HtmlInputText)
-                        hidFootMedicineCode.Focus()
+                        Dim txtMedicineName As HtmlInputText = DirectCast(.FindControl("TxtMedicineName"), HtmlInputText)
+                        txtMedicineName.Focus()
                         Exit Sub
                     End If
                     drTemp("Generic") = DirectCast(.FindControl("TxtGenericName"), HtmlInputText).Value
@@ -668,8 +668,8 @@ Partial Public Class NS_MedicineRequest
                 Dim decimalformat As String = FormatNumber("0", Convert.ToInt32(intDecimal))
                 Dim decimalformatamount As String = FormatNumber(IIf(IsDBNull(totalamt), 0, totalamt), Convert.ToInt32(intDecimal))
                 With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
-                    Dim decTotalAmount As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
-                    decTotalAmount.InnerHtml = IIf(IsDBNull(totalamt), decimalformat, decimalformatamount)
+                    Dim tdtotal As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
+                    tdtotal.InnerHtml = IIf(IsDBNull(totalamt), decimalformat, decimalformatamount)
                 End With
                 RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("TxtGenericName").Focus()
 
@@ -706,8 +706,8 @@ Partial Public Class NS_MedicineRequest
             Else
                 If RptAddItems.Items.Count = 0 Then
                     _genfun.RunScript(Me, "ShowError('Warning',' Please enter medicine details');", False)
-                    Dim hidfootMedicineName As HtmlInputText = DirectCast(.FindControl("TxtMedicineName"), HtmlInputText)
-                    hidfootMedicineName.Focus()
+                    Dim txtMedicineName As HtmlInputText = DirectCast(.FindControl("TxtMedicineName"), HtmlInputText)
+                    txtMedicineName.Focus()
                     Exit Sub
                 Else
                     SaveMedicineRequest()
