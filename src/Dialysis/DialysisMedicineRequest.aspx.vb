@@ -6,14 +6,12 @@ Imports System.Web.UI.HtmlControls
 
 Partial Public Class NS_MedicineRequest
     Inherits System.Web.UI.Page
-    Private _DtDoct As New DataTable
     Private _DtPharmacy As New DataTable
     Private _DtCommonMed As New DataTable
     Private _genfun As New GenFunction
 
     Private Sub LoadOutlets()
         Try
-            Dim objNurseStation As New NurseStationBLL
             Dim dtOutLets As New DataTable
             Dim objDialysis As New DialysisBLL
             dtOutLets = objDialysis.GetOutlets("", "I")
@@ -34,9 +32,6 @@ Partial Public Class NS_MedicineRequest
        Optional ByVal DocCode As String = "", Optional ByVal DPriority As String = "", _
        Optional ByVal DAdvice As String = "", Optional ByVal DocName As String = "", Optional ByVal OuCode As String = "")
         Try
-            Dim objCommon As New InPatientBLL
-            Dim dtPatDetail As New DataTable
-
             Dim objMedRequest As New IPMedicineRequestBLL
 
             DivPtNo.InnerText = Request.QueryString("Pt_No").ToString()
@@ -138,8 +133,6 @@ Partial Public Class NS_MedicineRequest
         dtDetailsToLoad = objDialysisBLL.GetMedReqMasterDetailsFromDialysis(Request.QueryString("Pt_No").ToString(), Session("HoCode"))
         RptItemDetails.DataSource = dtDetailsToLoad
         RptItemDetails.DataBind()
-
-        Dim objGenFun As New GenFunction
     End Sub
     Private Sub SaveMedicineRequest()
         Dim _master As New IPMedicineRequestDto
@@ -150,7 +143,6 @@ Partial Public Class NS_MedicineRequest
         Dim EditedSignal As New ArrayList
         Dim RemovedSignal As New ArrayList
         Dim SavedSignal As New ArrayList
-        Dim strMessage As String = ""
         Dim ErrMessage As String = ""
         Dim chk As Boolean
         Try
@@ -343,12 +335,9 @@ Partial Public Class NS_MedicineRequest
         Dim dtTemp As New DataTable
         Dim ObjMed As New IPMedicineRequestBLL
         Dim strMessage As String = ""
-        Dim SlNo, ToItemSlno, railId As Integer
+        Dim SlNo As Integer
         Dim ValidMessage As String
-        ToItemSlno = 0
-        railId = 0
         Dim dTotalAmount As Double = 0
-        Dim dRate As Double = 0
         ValidMessage = ""
         ' Add columns to your table.
         dtTemp.Columns.Add("Slno")
@@ -387,7 +376,6 @@ Partial Public Class NS_MedicineRequest
                 drTemp("Edited") = drComMed("Edited")
                 drTemp("ItemSlno") = SlNo
                 drTemp("UnitAmount") = drComMed("UnitAmount")
-                railId = SlNo
                 drTemp("BILLNO") = "N"
                 If drTemp("Qty") = "0" Then
                     If ValidMessage = "" Then
@@ -420,10 +408,9 @@ Partial Public Class NS_MedicineRequest
                     _genfun.RunScript(Me, "ShowError('Warning','" + System.Web.HttpUtility.JavaScriptStringEncode(ValidMessage) + "');", True)
                 End If
             End If
-            Dim TotAmount As Double = dTotalAmount
             With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
                 Dim tdtotal As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
-                tdtotal.InnerHtml = TotAmount
+                tdtotal.InnerHtml = dTotalAmount
             End With
 
         End If
@@ -431,7 +418,6 @@ Partial Public Class NS_MedicineRequest
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim objHospital As New HospitalBLL
         Dim ObjHosDto As New HospitalDto
-        Dim CritDentistDto As New HospitalDto
         Dim critobj As New Criteria
         ObjHosDto = objHospital.Retrieve(critobj)(0)
         Dim UsedDecimal As Decimal = Convert.ToDecimal(ObjHosDto.HospitalDecimal)
@@ -470,7 +456,6 @@ Partial Public Class NS_MedicineRequest
         Dim dtTemp As New DataTable
         Dim objGenFun As New GenFunction
         Dim hospitalDTO As New HospitalDto
-        Dim hospitalDTO1 As New HospitalDto
         Dim hospitalBLL As New HospitalBLL
         Dim criteria As New Criteria
         dtTemp.Columns.Add("Slno")
@@ -717,7 +702,6 @@ Partial Public Class NS_MedicineRequest
 
     End Sub
     Protected Sub btnView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnView.Click
-        Dim objGenFun As New GenFunction
         RptItemDetails.Visible = True
         RptAddItems.Visible = False
         btnCancel.Visible = True

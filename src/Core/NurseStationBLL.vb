@@ -1,4 +1,0 @@
-Namespace Cylaza.Sysatro.CAS.Core
-    Public Class NurseStationBLL
-    End Class
-End Namespace
