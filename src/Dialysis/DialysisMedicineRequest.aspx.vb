@@ -38,8 +38,8 @@ Partial Public Class NS_MedicineRequest
 
             Dim ReqNoDisp As String = ""
             If DocCode <> "" Then
-                HidDocCode.Value = DocCode.ToString
-                txtDocName.Value = DocName.ToString
+                HidDocCode.Value = DocCode
+                txtDocName.Value = DocName
             End If
             If ReqNo <> "" Then
                 Dim sPharmacyNum As String = ""
@@ -53,16 +53,16 @@ Partial Public Class NS_MedicineRequest
                 ReqNoDisp = sReqNo
             End If
             If PharmacyCode <> "" Then
-                DdlPharmasy.SelectedValue = PharmacyCode.ToString
+                DdlPharmasy.SelectedValue = PharmacyCode
             End If
 
             If DPriority <> "" Then
-                DdlPrioriytStat.SelectedValue = DPriority.ToString
+                DdlPrioriytStat.SelectedValue = DPriority
             End If
             If OuCode.Trim() <> "" Then
                 DdlOutLets.SelectedValue = OuCode.Trim()
             End If
-            Div_Med_Req_No.InnerText = ReqNoDisp.ToString
+            Div_Med_Req_No.InnerText = ReqNoDisp
 
         Catch ex As Exception
             _genfun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
@@ -201,9 +201,9 @@ Partial Public Class NS_MedicineRequest
                     _details.UnitAmount = Convert.ToSingle(DirectCast(.Items(itms).FindControl("hidUnitAmount"), HtmlInputHidden).Value)
 
                     _details.SaveOrder = Convert.ToInt32(DirectCast(.Items(itms).FindControl("hidItemSlno"), HtmlInputHidden).Value)
-                    _details.IsEdited = IIf(DirectCast(.Items(itms).FindControl("hidEdited"), HtmlInputHidden).Value = 1, True, False)
-                    _details.IsRemoved = IIf(DirectCast(.Items(itms).FindControl("hidRemoved"), HtmlInputHidden).Value = 1, True, False)
-                    _details.IsSaved = IIf(DirectCast(.Items(itms).FindControl("hidSaved"), HtmlInputHidden).Value = 0, False, True)
+                    _details.IsEdited = DirectCast(.Items(itms).FindControl("hidEdited"), HtmlInputHidden).Value = 1
+                    _details.IsRemoved = DirectCast(.Items(itms).FindControl("hidRemoved"), HtmlInputHidden).Value = 1
+                    _details.IsSaved = DirectCast(.Items(itms).FindControl("hidSaved"), HtmlInputHidden).Value <> 0
                     _details.MultiHospitalCode = Session("HoCode").ToString().Trim()
                     If hidCommnmedCode.Value <> "" Then
                         _details.ReqNo = sPharmacyNum
@@ -393,7 +393,7 @@ Partial Public Class NS_MedicineRequest
                         strMessage = strMessage & "," & drComMed("Medicine")
                     End If
                 Else
-                    dTotalAmount = Convert.ToDouble(dTotalAmount) + drTemp("Amount")
+                    dTotalAmount = dTotalAmount + drTemp("Amount")
                     dtTemp.Rows.Add(drTemp)
                 End If
             Next
@@ -420,7 +420,7 @@ Partial Public Class NS_MedicineRequest
         Dim ObjHosDto As New HospitalDto
         Dim critobj As New Criteria
         ObjHosDto = objHospital.Retrieve(critobj)(0)
-        Dim UsedDecimal As Decimal = Convert.ToDecimal(ObjHosDto.HospitalDecimal)
+        Dim UsedDecimal As Integer = ObjHosDto.HospitalDecimal
         _genfun.CheckSession()
         If IsPostBack = False Then
             Dim objDoctor As New DoctorBLL
@@ -464,7 +464,7 @@ Partial Public Class NS_MedicineRequest
         dtTemp.Columns.Add("Medicine")
         dtTemp.Columns.Add("MedicineCode")
         dtTemp.Columns.Add("Qty")
-        dtTemp.Columns.Add("AmountForQuantity", Type.GetType("System.Double"))
+        dtTemp.Columns.Add("AmountForQuantity", GetType(Double))
         dtTemp.Columns.Add("Amount")
         dtTemp.Columns.Add("TotalAmount")
         dtTemp.Columns.Add("ItemSlno")
@@ -474,7 +474,7 @@ Partial Public Class NS_MedicineRequest
         dtTemp.Columns.Add("Removed")
         dtTemp.Columns.Add("Edited")
         hospitalDTO = hospitalBLL.Retrieve(criteria)(0)
-        Dim intDecimal As Decimal = Convert.ToDecimal(hospitalDTO.HospitalDecimal)
+        Dim intDecimal As Integer = hospitalDTO.HospitalDecimal
         Select Case e.CommandName
 
             Case "AddRow"
@@ -513,10 +513,10 @@ Partial Public Class NS_MedicineRequest
                         drTemp("MedicineCode") = DirectCast(.Items(itms).FindControl("hidMedicineCode"), HtmlInputHidden).Value
                         drTemp("Qty") = DirectCast(.Items(itms).FindControl("hidQty"), HtmlInputHidden).Value
                         Dim dItemAmount As Double = Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
-                        Dim strFormat As String = FormatNumber(dItemAmount, Convert.ToInt32(intDecimal))
+                        Dim strFormat As String = FormatNumber(dItemAmount, intDecimal)
                         drTemp("AmountForQuantity") = Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                         drTemp("Amount") = strFormat
-                        dAmount = Convert.ToDouble(dAmount) + Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
+                        dAmount = dAmount + Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                         drTemp("TotalAmount") = dAmount
                         drTemp("Saved") = DirectCast(.Items(itms).FindControl("hidSaved"), HtmlInputHidden).Value
                         drTemp("Removed") = DirectCast(.Items(itms).FindControl("hidRemoved"), HtmlInputHidden).Value
@@ -557,11 +557,11 @@ Partial Public Class NS_MedicineRequest
                     drTemp("Qty") = DirectCast(.FindControl("TxtQty"), HtmlInputText).Value
                     Dim dblAmount As Double = 0.0
                     dblAmount = Convert.ToDouble(DirectCast(.FindControl("TxtAmount"), HtmlInputText).Value)
-                    Dim strAmtFormat As String = FormatNumber(dblAmount, Convert.ToInt32(intDecimal))
+                    Dim strAmtFormat As String = FormatNumber(dblAmount, intDecimal)
                     drTemp("AmountForQuantity") = dblAmount
                     drTemp("Amount") = strAmtFormat
-                    dAmount1 = Convert.ToDouble(dAmount1) + Convert.ToDouble(DirectCast(.FindControl("TxtAmount"), HtmlInputText).Value)
-                    Dim strFormat As String = FormatNumber(dAmount1, Convert.ToInt32(intDecimal))
+                    dAmount1 = dAmount1 + Convert.ToDouble(DirectCast(.FindControl("TxtAmount"), HtmlInputText).Value)
+                    Dim strFormat As String = FormatNumber(dAmount1, intDecimal)
                     drTemp("TotalAmount") = strFormat
                     drTemp("UnitAmount") = DirectCast(.FindControl("HidUnitAmount"), HtmlInputHidden).Value
                     If dtTemp.Select("MedicineCode='" & DirectCast(.FindControl("hidFootMedicineCode"), HtmlInputHidden).Value & "'").Count = 0 Then
@@ -573,12 +573,12 @@ Partial Public Class NS_MedicineRequest
                 RptAddItems.DataBind()
                 dAmount1 = 0.0
                 For itms As Integer = 0 To RptAddItems.Items.Count - 1
-                    dAmount1 = Convert.ToDouble(dAmount1) + Convert.ToDouble(DirectCast(RptAddItems.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
+                    dAmount1 = dAmount1 + Convert.ToDouble(DirectCast(RptAddItems.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                 Next
                 With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
                     Dim tdtotal As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
 
-                    tdtotal.InnerHtml = FormatNumber(dAmount1, Convert.ToInt32(intDecimal))
+                    tdtotal.InnerHtml = FormatNumber(dAmount1, intDecimal)
                 End With
                 RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0).FindControl("TxtGenericName").Focus()
                 ViewState("Added") = "Y"
@@ -625,7 +625,7 @@ Partial Public Class NS_MedicineRequest
                             drTemp("Qty") = DirectCast(.Items(itms).FindControl("hidQty"), HtmlInputHidden).Value
                             drTemp("AmountForQuantity") = Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                             Dim dAmountDel As Double = Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
-                            Dim strAmounttFormat As String = FormatNumber(dAmountDel, Convert.ToInt32(intDecimal))
+                            Dim strAmounttFormat As String = FormatNumber(dAmountDel, intDecimal)
                             drTemp("Amount") = strAmounttFormat
                             drTemp("UnitAmount") = DirectCast(.Items(itms).FindControl("hidUnitAmount"), HtmlInputHidden).Value
                             drTemp("Saved") = DirectCast(.Items(itms).FindControl("hidSaved"), HtmlInputHidden).Value
@@ -640,7 +640,7 @@ Partial Public Class NS_MedicineRequest
                             ToItemSlno = drTemp("ItemSlno")
 
                             drTemp("BILLNO") = "N"
-                            dAmount = Convert.ToDouble(dAmount) + Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
+                            dAmount = dAmount + Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                             dtTemp.Rows.Add(drTemp)
                         End If
                     Next
@@ -650,8 +650,8 @@ Partial Public Class NS_MedicineRequest
                 RptAddItems.DataSource = dtTemp
                 RptAddItems.DataBind()
                 Dim totalamt As Object = dtTemp.Compute("Sum(AmountForQuantity)", "Removed <>'1'")
-                Dim decimalformat As String = FormatNumber("0", Convert.ToInt32(intDecimal))
-                Dim decimalformatamount As String = FormatNumber(IIf(IsDBNull(totalamt), 0, totalamt), Convert.ToInt32(intDecimal))
+                Dim decimalformat As String = FormatNumber("0", intDecimal)
+                Dim decimalformatamount As String = FormatNumber(IIf(IsDBNull(totalamt), 0, totalamt), intDecimal)
                 With RptAddItems.Controls(RptAddItems.Controls.Count - 1).Controls(0)
                     Dim tdtotal As HtmlTableCell = DirectCast(.FindControl("tdtotal"), HtmlTableCell)
                     tdtotal.InnerHtml = IIf(IsDBNull(totalamt), decimalformat, decimalformatamount)
