@@ -208,11 +208,7 @@ Partial Public Class NS_MedicineRequest
                     If hidCommnmedCode.Value <> "" Then
                         _details.ReqNo = sPharmacyNum
                     Else
-                        If _details.IsEdited = True Or _details.IsRemoved = True Then
-                            _details.ReqNo = Div_Med_Req_No.InnerText
-                        Else
-                            _details.ReqNo = Div_Med_Req_No.InnerText
-                        End If
+                        _details.ReqNo = Div_Med_Req_No.InnerText
                     End If
                     If _details.IsEdited = True Then
                         EditedSignal.Add(1)
@@ -444,7 +440,6 @@ Partial Public Class NS_MedicineRequest
             End If
             hfdecimalcount.Value = CStr(UsedDecimal)
         End If
-        DdlPharmasy.Focus()
         DdlPharmasy.Focus()
     End Sub
     Protected Sub RptAddItems_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.RepeaterCommandEventArgs) Handles RptAddItems.ItemCommand
