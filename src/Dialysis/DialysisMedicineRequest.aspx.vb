@@ -509,9 +509,9 @@ Partial Public Class NS_MedicineRequest
                         drTemp("Qty") = DirectCast(.Items(itms).FindControl("hidQty"), HtmlInputHidden).Value
                         Dim dItemAmount As Double = Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
                         Dim strFormat As String = FormatNumber(dItemAmount, intDecimal)
-                        drTemp("AmountForQuantity") = Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
+                        drTemp("AmountForQuantity") = dItemAmount
                         drTemp("Amount") = strFormat
-                        dAmount = dAmount + Convert.ToDouble(DirectCast(.Items(itms).FindControl("hidAmount"), HtmlInputHidden).Value)
+                        dAmount = dAmount + dItemAmount
                         drTemp("TotalAmount") = dAmount
                         drTemp("Saved") = DirectCast(.Items(itms).FindControl("hidSaved"), HtmlInputHidden).Value
                         drTemp("Removed") = DirectCast(.Items(itms).FindControl("hidRemoved"), HtmlInputHidden).Value
@@ -555,7 +555,7 @@ Partial Public Class NS_MedicineRequest
                     Dim strAmtFormat As String = FormatNumber(dblAmount, intDecimal)
                     drTemp("AmountForQuantity") = dblAmount
                     drTemp("Amount") = strAmtFormat
-                    dAmount1 = dAmount1 + Convert.ToDouble(DirectCast(.FindControl("TxtAmount"), HtmlInputText).Value)
+                    dAmount1 = dAmount1 + dblAmount
                     Dim strFormat As String = FormatNumber(dAmount1, intDecimal)
                     drTemp("TotalAmount") = strFormat
                     drTemp("UnitAmount") = DirectCast(.FindControl("HidUnitAmount"), HtmlInputHidden).Value
